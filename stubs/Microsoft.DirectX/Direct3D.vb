@@ -128,7 +128,6 @@ Namespace Microsoft.DirectX.Direct3D
         Public Y As Integer
         Public Width As Integer
         Public Height As Integer
-        Public MinZ As Single
         Public MaxZ As Single
     End Structure
 

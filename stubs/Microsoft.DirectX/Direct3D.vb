@@ -413,14 +413,13 @@ Namespace Microsoft.DirectX.Direct3D
             gdiFont = font
         End Sub
 
-        ' Draws the text with GDI+ in the rectangle on target 0 and returns its height.
-        Public Function DrawText(ByVal sprite As Sprite, ByVal text As String, ByVal rect As Rectangle, ByVal format As DrawTextFormat, ByVal color As Color) As Integer
+        ' Draws the text with GDI+ in the rectangle on target 0.
+        Public Sub DrawText(ByVal sprite As Sprite, ByVal text As String, ByVal rect As Rectangle, ByVal format As DrawTextFormat, ByVal color As Color)
             Using g As Graphics = device.TargetGraphics(), brush As New SolidBrush(color), layout As New StringFormat()
                 If (format And DrawTextFormat.WordBreak) = 0 Then layout.FormatFlags = StringFormatFlags.NoWrap
                 g.DrawString(text, gdiFont, brush, rect, layout)
-                Return CInt(g.MeasureString(text, gdiFont, rect.Width, layout).Height)
             End Using
-        End Function
+        End Sub
     End Class
 
 End Namespace

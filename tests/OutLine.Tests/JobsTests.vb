@@ -34,7 +34,7 @@ Public Class JobsTests
                 Application.DoEvents()
                 If Date.Now > limit Then Throw New TimeoutException("no frame presented")
             Loop
-            Do While (renderThread.ThreadState And ThreadState.WaitSleepJoin) = 0
+            Do While (renderThread.ThreadState And (ThreadState.WaitSleepJoin Or ThreadState.Stopped)) = 0
                 Thread.Sleep(1)
             Loop
         End Sub

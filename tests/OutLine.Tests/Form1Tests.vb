@@ -4,8 +4,8 @@ Imports System.Reflection
 Imports System.Threading
 Imports Microsoft.DirectX
 
-' One test a job of shared/JOBS.md, through Form1 as Sub Main starts it.
-Public Class JobsTests
+' Form1 as Sub Main starts it: its frames, keys, mesh loading and start errors.
+Public Class Form1Tests
     Implements IDisposable
 
     Private started As Demo

@@ -124,8 +124,6 @@ Namespace Microsoft.DirectX.Direct3D
     End Class
 
     Public Structure Viewport
-        Public X As Integer
-        Public Y As Integer
         Public Width As Integer
         Public Height As Integer
         Public MaxZ As Single
@@ -165,13 +163,12 @@ Namespace Microsoft.DirectX.Direct3D
         Private ReadOnly textures(7) As BaseTexture
 
         ' A presentation size of 0 in a window takes the window's client size.
-        Public Sub New(ByVal adapter As Integer, ByVal deviceType As DeviceType, ByVal renderWindowHandle As IntPtr, ByVal behaviorFlags As CreateFlags, ByVal ParamArray presentationParameters() As PresentParameters)
+        Public Sub New(ByVal adapter As Integer, ByVal deviceType As DeviceType, ByVal renderWindowHandle As IntPtr, ByVal behaviorFlags As CreateFlags, ByVal presentationParameters As PresentParameters)
             window = Control.FromHandle(renderWindowHandle)
-            Dim params As PresentParameters = presentationParameters(0)
-            Dim width As Integer = params.BackBufferWidth
-            Dim height As Integer = params.BackBufferHeight
-            If params.Windowed AndAlso width = 0 Then width = window.ClientSize.Width
-            If params.Windowed AndAlso height = 0 Then height = window.ClientSize.Height
+            Dim width As Integer = presentationParameters.BackBufferWidth
+            Dim height As Integer = presentationParameters.BackBufferHeight
+            If presentationParameters.Windowed AndAlso width = 0 Then width = window.ClientSize.Width
+            If presentationParameters.Windowed AndAlso height = 0 Then height = window.ClientSize.Height
             backBuffer = New Surface(New Bitmap(width, height))
             targets(0) = backBuffer
             Viewport = New Viewport With {.Width = width, .Height = height, .MaxZ = 1}
@@ -253,7 +250,7 @@ Namespace Microsoft.DirectX.Direct3D
         End Function
 
         Private Function ViewportRectangle() As Rectangle
-            Return New Rectangle(Viewport.X, Viewport.Y, Viewport.Width, Viewport.Height)
+            Return New Rectangle(0, 0, Viewport.Width, Viewport.Height)
         End Function
     End Class
 
@@ -413,11 +410,10 @@ Namespace Microsoft.DirectX.Direct3D
             gdiFont = font
         End Sub
 
-        ' Draws the text with GDI+ in the rectangle on target 0.
+        ' Draws the text with GDI+ in the rectangle on target 0, wrapping at word breaks.
         Public Sub DrawText(ByVal sprite As Sprite, ByVal text As String, ByVal rect As Rectangle, ByVal format As DrawTextFormat, ByVal color As Color)
-            Using g As Graphics = device.TargetGraphics(), brush As New SolidBrush(color), layout As New StringFormat()
-                If (format And DrawTextFormat.WordBreak) = 0 Then layout.FormatFlags = StringFormatFlags.NoWrap
-                g.DrawString(text, gdiFont, brush, rect, layout)
+            Using g As Graphics = device.TargetGraphics(), brush As New SolidBrush(color)
+                g.DrawString(text, gdiFont, brush, rect)
             End Using
         End Sub
     End Class
